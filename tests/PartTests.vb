@@ -63,6 +63,14 @@ Public Class PartTests
     End Sub
 
     <Fact>
+    Sub Utf8CopiesEndEveryLineWithCrLf()
+        Dim input = ConvertSample(Nothing)
+        Dim utf8 = Encoding.UTF8.GetBytes(Sample.Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf) & vbCrLf)
+        Assert.Equal(utf8, File.ReadAllBytes(input & ".utf8n.txt"))
+        Assert.Equal(Encoding.UTF8.GetPreamble().Concat(utf8), File.ReadAllBytes(input & ".utf8.txt"))
+    End Sub
+
+    <Fact>
     Sub WithoutUsableFileEachPrintsItsPromptAndWritesNothing()
         Assert.Equal("変換するビットマップファイルを指定して下さい", Run("001_part").TrimEnd())
         Assert.EndsWith(vbLf & "ファイルを指定して下さい", Run("002_part").TrimEnd())

@@ -24,6 +24,8 @@ Module MyModule
             Dim utf8y As New UTF8Encoding(True)
             Dim sw As StreamWriter = New StreamWriter(arg(1) + ".utf8n.txt", False, utf8n)
             Dim sw2 As StreamWriter = New StreamWriter(arg(1) + ".utf8.txt", False, utf8y)
+            sw.NewLine = vbCrLf
+            sw2.NewLine = vbCrLf
             ' Line-by-line copying rewrites every line ending as CRLF and ends the file with one,
             ' unlike the ReadToEnd pass below.
             Dim inStr As String = sr.ReadLine
