@@ -40,7 +40,8 @@ Module MyModule
             sr.Dispose()
             sw.Dispose()
             sw2.Dispose()
-        Catch
+        Catch ex As Exception
+            Console.WriteLine(ex.Message)
         End Try
 
         Try
@@ -59,7 +60,8 @@ Module MyModule
             sr.Dispose()
             sw.Dispose()
             sw2.Dispose()
-        Catch
+        Catch ex As Exception
+            Console.WriteLine(ex.Message)
         End Try
 
     End Sub
