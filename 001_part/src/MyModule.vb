@@ -8,7 +8,7 @@ Module MyModule
 
 
         ' Index 0 holds the program's own path, so the file is index 1.
-        If Environment.GetCommandLineArgs.Length > 1 Then
+        If cmds.Length > 1 Then
             Console.WriteLine(cmds(1))
         Else
             Console.WriteLine("変換するビットマップファイルを指定して下さい")
@@ -18,7 +18,7 @@ Module MyModule
         Dim bmp As New Bitmap(cmds(1))
 
         ' Keeps the folder and name; only the extension changes.
-        bmp.Save(IO.Path.ChangeExtension(cmds(1), ".png"), Imaging.ImageFormat.Png)
+        bmp.Save(IO.Path.ChangeExtension(cmds(1), ".png"), ImageFormat.Png)
 
 
         bmp.Dispose()
