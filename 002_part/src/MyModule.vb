@@ -48,7 +48,7 @@ Module MyModule
             Dim sr As StreamReader = New StreamReader(arg(1), Encoding.GetEncoding(932))
 
             Dim sw As StreamWriter = New StreamWriter(arg(1) + ".ujis.txt", False, Encoding.GetEncoding(51932))
-            Dim sw2 As StreamWriter = New StreamWriter(arg(1) + ".unicode.txt", False, Encoding.GetEncoding(1200))
+            Dim sw2 As StreamWriter = New StreamWriter(arg(1) + ".unicode.txt", False, Encoding.Unicode)
             Dim inStr As String = sr.ReadToEnd()
             sw.Write(inStr)
             sw2.Write(inStr)
